@@ -33,7 +33,9 @@ Public Class CreateAdminAccountTests
         Assert.Contains("You must specify your domain UserID.", alerts)
         Assert.Contains("You must specify your First Name.", alerts)
 
-        Assert.Equal("/setup/setupcomplete.aspx", Open(New Dictionary(Of String, String) From {{"UserID", "CORP\JSmith"}, {"FirstName", "John"}, {"Surname", "Smith"}, {"EmailAddress", "js@corp"}}))
+        Dim admin As New Dictionary(Of String, String) From {{"UserID", "CORP\JSmith"}, {"FirstName", "John"}, {"Surname", "Smith"}, {"EmailAddress", "js@corp"}}
+        Assert.Equal("/setup/setupcomplete.aspx", Open(admin))
+        Open(admin)
         Assert.Equal("corp\jsmith|John|Smith|js@corp" & vbLf & "corp\jsmith" & vbLf & "Setup Complete" & vbLf, Sql("SELECT * FROM UserAccounts; SELECT * FROM PrivilegedAccountPermissions; SELECT SetupStage FROM SystemSettings"))
         Assert.Equal("/setup/setupstage.aspx", Open())
     End Sub

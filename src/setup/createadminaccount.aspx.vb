@@ -27,8 +27,6 @@ Public Class setup_createadminaccount
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
-        ' Stage and authentication checks run only on the first GET; postbacks from the Next
-        ' button skip them.
         If Not Page.IsPostBack Then
 
             Setup.Read_SetupStage()
@@ -63,6 +61,9 @@ Public Class setup_createadminaccount
     End Sub
 
     Protected Sub NextButton_Click(sender As Object, e As EventArgs) Handles NextButton.Click
+
+        Setup.Read_SetupStage()
+        If Session("FormsBasedAuthentication") = True OrElse Session("SetupStage") <> "Create Admin Account" Then Return
 
         Dim passedValidation As Boolean = True
         ' Example: "corp\jsmith" splits into {"corp", "jsmith"}. "jsmith" gives one element and
