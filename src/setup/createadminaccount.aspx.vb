@@ -46,7 +46,7 @@ Public Class setup_createadminaccount
 
                 ' Passing True ends the response here, so the "finished loading" log line is only
                 ' written when no redirect happens.
-                System.Web.HttpContext.Current.Response.Redirect("/setup/createadminaccountforms.aspx", True)
+                Response.Redirect("/setup/createadminaccountforms.aspx", True)
 
             ElseIf Session("SetupStage") <> "Create Admin Account" Then
 
