@@ -109,7 +109,6 @@ Public Class setup_createadminaccount
     ''' </summary>
     Public Sub QueryADDomainNetBIOS()
 
-        Dim strSQL As String = ""
         Dim cmd As System.Data.OleDb.OleDbCommand
         Dim conn As System.Data.OleDb.OleDbConnection
         Dim obj As System.Data.OleDb.OleDbDataReader
@@ -119,9 +118,7 @@ Public Class setup_createadminaccount
         conn = New OleDb.OleDbConnection("Provider=SQLNCLI11;" & System.Configuration.ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
         conn.Open()
 
-        strSQL = "SELECT ADDomainNetBIOS FROM [ADDomains]"
-
-        cmd = New OleDb.OleDbCommand(strSQL, conn)
+        cmd = New OleDb.OleDbCommand("SELECT ADDomainNetBIOS FROM [ADDomains]", conn)
         obj = cmd.ExecuteReader
 
         If obj.HasRows Then
