@@ -111,7 +111,7 @@ Public Class setup_createadminaccount
 
         Dim cmd As System.Data.OleDb.OleDbCommand
         Dim conn As System.Data.OleDb.OleDbConnection
-        Dim obj As System.Data.OleDb.OleDbDataReader
+        Dim reader As System.Data.OleDb.OleDbDataReader
 
         ' The provider is prepended here, so the configured connection string must not carry its
         ' own Provider.
@@ -119,17 +119,17 @@ Public Class setup_createadminaccount
         conn.Open()
 
         cmd = New OleDb.OleDbCommand("SELECT ADDomainNetBIOS FROM [ADDomains]", conn)
-        obj = cmd.ExecuteReader
+        reader = cmd.ExecuteReader
 
-        If obj.HasRows Then
+        If reader.HasRows Then
 
-            While obj.Read
-                UserID.Text = obj("ADDomainNetBIOS").ToString.ToLower() & "\"
+            While reader.Read
+                UserID.Text = reader("ADDomainNetBIOS").ToString.ToLower() & "\"
             End While
 
         End If
 
-        obj.Dispose()
+        reader.Dispose()
         cmd.Dispose()
         conn.Dispose()
 
