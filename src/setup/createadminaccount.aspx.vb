@@ -109,6 +109,7 @@ Public Class setup_createadminaccount
     ''' </summary>
     Public Sub QueryADDomainNetBIOS()
 
+        Dim strSQL As String = ""
         Dim cmd As System.Data.OleDb.OleDbCommand
         Dim conn As System.Data.OleDb.OleDbConnection
         Dim reader As System.Data.OleDb.OleDbDataReader
@@ -118,7 +119,9 @@ Public Class setup_createadminaccount
         conn = New OleDb.OleDbConnection("Provider=SQLNCLI11;" & System.Configuration.ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
         conn.Open()
 
-        cmd = New OleDb.OleDbCommand("SELECT ADDomainNetBIOS FROM [ADDomains]", conn)
+        strSQL = "SELECT ADDomainNetBIOS FROM [ADDomains]"
+
+        cmd = New OleDb.OleDbCommand(strSQL, conn)
         reader = cmd.ExecuteReader
 
         If reader.HasRows Then
